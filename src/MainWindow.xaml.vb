@@ -27,7 +27,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub MainWindow_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
-        If IO.File.Exists("d:\Anions.da") = False Then WriteData()
+        If IO.File.Exists("Anions.da") = False Then WriteData()
         ' Must run before lv2 is built and before the first calculation, since both index Anions
         ' and Valance.
         readData()
@@ -196,7 +196,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ButtonEquals_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles ButtonEquals.Click
-        If txMolarity.Text Is Nothing Then
+        If txMolarity.Text = "" Then
             Dim Result = MessageBox.Show("          Molarity must have a value.           ")
             txMolarity.Focus()
         Else
@@ -303,7 +303,7 @@ Partial Public Class MainWindow
         Dim ccaoh2 As Boolean = False
         ' PT = 3 fixes the polynomial degree for every anion. When Kb2 = Kb3 = 0 the extra terms
         ' vanish: KD = H^3 + KB1*H^2 and aO = H/(H+KB1), e.g. KB1 = 1E-5 at pH 5 gives aO = 0.5.
-        Dim PT As Double = 3, niu As Integer = 0
+        Dim PT As Double = 3, niu As Double = 0
         Dim Valance_Number As Integer
         Dim Valance_Atom As String = Valance(lv2.SelectedIndex)
         Select Case Valance_Atom
@@ -428,7 +428,7 @@ Partial Public Class MainWindow
     Sub WriteData()
         ' Writes one line per anion: its name, its charge, then its constants, separated by
         ' spaces.
-        Dim fileTo As New StreamWriter("d:\Anions.da")
+        Dim fileTo As New StreamWriter("Anions.da")
         fileTo.Write("OH ")
         fileTo.Write("- ")
         fileTo.Write("10000")
