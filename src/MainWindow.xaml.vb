@@ -157,8 +157,9 @@ Partial Public Class MainWindow
 
 
     Private Sub Button0_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Button0.Click, Button1.Click, Button2.Click, Button3.Click, Button4.Click, Button5.Click, Button6.Click, Button7.Click, Button8.Click, Button9.Click, ButtonPoint.Click
-        ' Each button's Tag holds the character it inserts, and a second point is refused.
-        If (InStr(txMolarity.Text, ".") > 0 And sender.tag = ".") Then
+        ' Each button's Tag holds the character it inserts, and a point is refused once the box
+        ' holds a point or a comma.
+        If ((InStr(txMolarity.Text, ".") > 0 Or InStr(txMolarity.Text, ",") > 0) And sender.tag = ".") Then
             e.Handled = True
         Else
             ' Replaces any selection, inserts at the caret and moves the caret past the new
@@ -360,6 +361,7 @@ Partial Public Class MainWindow
                 End Select
             End If
         End While
+        reader.Close()
         ' Hydroxide overrides the file constant. With H + niu becomes Mfc, and with K + it becomes
         ' 0.
         If Anions(lv2.SelectedIndex) = "OH" Then
@@ -506,6 +508,7 @@ Partial Public Class MainWindow
                     baseAnion.Add(BaseName_Xml)
             End Select
         End While
+        reader.Close()
     End Sub
     Private Sub TitlePath_MouseLeftButtonDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles TitlePath.MouseLeftButtonDown
         DragMove()
