@@ -72,7 +72,7 @@ Partial Public Class MainWindow
             For j As Short = 0 To st.Length - 1
                 Dim c As String = st.Substring(j, 1)
                 ' Characters with codes 48 through 56 are set as subscripts, e.g. the 4 in SO4.
-                If CInt(Asc(c)) < 57 And CInt(Asc(c)) > 47 Then
+                If Asc(c) < 57 And Asc(c) > 47 Then
                     Dim run As Run = New Run
                     run.Text = c
                     run.BaselineAlignment = BaselineAlignment.Subscript
@@ -90,7 +90,7 @@ Partial Public Class MainWindow
                         Exit For
                     End If
                     ' Other characters with codes up to 48 are dropped.
-                    If (CInt(Asc(c)) > 48) Then
+                    If Asc(c) > 48 Then
                         Dim run As Run = New Run
                         run.Text = c
                         run.FontSize = 14
@@ -118,7 +118,7 @@ Partial Public Class MainWindow
             st = Cations(i)
             For j As Short = 0 To st.Length - 1
                 Dim c As String = st.Substring(j, 1)
-                If CInt(Asc(c)) < 57 And CInt(Asc(c)) > 47 Then
+                If Asc(c) < 57 And Asc(c) > 47 Then
                     Dim run As Run = New Run
                     run.Text = c
                     run.BaselineAlignment = BaselineAlignment.Subscript
@@ -133,7 +133,7 @@ Partial Public Class MainWindow
                         t.Inlines.Add(run)
                         Exit For
                     End If
-                    If CInt(Asc(c)) > 48 Then
+                    If Asc(c) > 48 Then
                         Dim run As Run = New Run
                         run.Text = c
                         run.FontSize = 14
@@ -198,7 +198,7 @@ Partial Public Class MainWindow
 
     Private Sub ButtonEquals_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles ButtonEquals.Click
         If txMolarity.Text = "" Then
-            Dim Result = MessageBox.Show("          Molarity must have a value.           ")
+            MessageBox.Show("          Molarity must have a value.           ")
             txMolarity.Focus()
         Else
             Dim de As Integer
@@ -237,7 +237,7 @@ Partial Public Class MainWindow
             txpH.Text = "pH of " & CDbl(txMolarity.Text) & "M "
             For i As Short = 0 To comp.Length - 1
                 Dim c As String = comp.Substring(i, 1)
-                If CInt(Asc(c)) < 57 And CInt(Asc(c)) > 47 Then
+                If Asc(c) < 57 And Asc(c) > 47 Then
                     Dim run As Run = New Run
                     run.Text = c
                     run.BaselineAlignment = BaselineAlignment.Subscript
@@ -253,7 +253,7 @@ Partial Public Class MainWindow
                         Exit For
                     End If
                     ' Parentheses are kept here so "(NH4)" shows them.
-                    If CInt(Asc(c)) > 48 Or c = ")" Or c = "(" Then
+                    If Asc(c) > 48 Or c = ")" Or c = "(" Then
                         Dim run As Run = New Run
                         run.Text = c
                         run.FontSize = 18
@@ -297,7 +297,7 @@ Partial Public Class MainWindow
         Dim H2O_Dissociation As Double = 0.00000000000001
         Dim FormaicCalcium As Double = 0.0, Hydrolysis_K As Double = 0.0, Kb2 As Double = 0.0, Kb3 As Double = 0.0
         Dim Base_pKb2 As Double = 0.0, Base As Double = 14.0, step_pH As Double = 0.001
-        Dim pKw As Double = Math.Log10(H2O_Dissociation), Molarity_Apply_50 As Double = 20.0
+        Dim Molarity_Apply_50 As Double = 20.0
         ' Mfc and Molarity_Apply_50 scale every term by 20. The balance is only tested for sign,
         ' so this factor does not move the root.
         Dim Mfc As Double = ((CDbl(txMolarity.Text)) * 20), KB1 As Double = 0
@@ -424,8 +424,7 @@ Partial Public Class MainWindow
             End If
         Next
         Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(Nick_cult)
-        ' The string converts to 15.
-        Return "15"
+        Return 15
     End Function
     Sub WriteData()
         ' Writes one line per anion: its name, its charge, then its constants, separated by
