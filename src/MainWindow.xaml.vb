@@ -286,7 +286,7 @@ Partial Public Class MainWindow
     ''' never turns positive.
     ''' </summary>
     Function CalculatepH() As Double
-        Dim Nick_cult As String = CultureInfo.CurrentCulture.Name
+        Dim User_Culture As String = CultureInfo.CurrentCulture.Name
         If CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator <> "." Then
             Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo("en-US")
             txMolarity.Text = txMolarity.Text.Replace(",", ".")
@@ -295,13 +295,13 @@ Partial Public Class MainWindow
         '       D i s s o l v e d    C o mp o u n d
         '*********************************************************
         Dim H2O_Dissociation As Double = 0.00000000000001
-        Dim FormaicCalcium As Double = 0.0, Hydrolysis_K As Double = 0.0, Kb2 As Double = 0.0, Kb3 As Double = 0.0
-        Dim Base_pKb2 As Double = 0.0, Base As Double = 14.0, step_pH As Double = 0.001
-        Dim Molarity_Apply_50 As Double = 20.0
-        ' Mfc and Molarity_Apply_50 scale every term by 20. The balance is only tested for sign,
+        Dim Ammonium_Mfc As Double = 0.0, Hydrolysis_K As Double = 0.0, Kb2 As Double = 0.0, Kb3 As Double = 0.0
+        Dim Start_pH As Double = 0.0, End_pH As Double = 14.0, step_pH As Double = 0.001
+        Dim Molarity_Scale As Double = 20.0
+        ' Mfc and Molarity_Scale scale every term by 20. The balance is only tested for sign,
         ' so this factor does not move the root.
-        Dim Mfc As Double = ((CDbl(txMolarity.Text)) * 20), KB1 As Double = 0
-        Dim ccaoh2 As Boolean = False
+        Dim Mfc As Double = CDbl(txMolarity.Text) * Molarity_Scale, KB1 As Double = 0
+        Dim isHydroxide As Boolean = False
         ' PT = 3 fixes the polynomial degree for every anion. When Kb2 = Kb3 = 0 the extra terms
         ' vanish: KD = H^3 + KB1*H^2 and aO = H/(H+KB1), e.g. KB1 = 1E-5 at pH 5 gives aO = 0.5.
         Dim PT As Double = 3, niu As Double = 0
@@ -323,7 +323,7 @@ Partial Public Class MainWindow
                 niu = (Valance_Number * Mfc)
             Case 0
                 niu = 0
-                FormaicCalcium = (Valance_Number * Mfc)
+                Ammonium_Mfc = (Valance_Number * Mfc)
                 ' This gives about 5.62E-10, so af at pH 7 is 1E-7/(1E-7 + 5.62E-10), about 0.994.
                 Hydrolysis_K = (H2O_Dissociation / 1.78E-05)
         End Select
@@ -366,13 +366,13 @@ Partial Public Class MainWindow
         ' 0.
         If Anions(lv2.SelectedIndex) = "OH" Then
             KB1 = 10000
-            ccaoh2 = True
+            isHydroxide = True
             If lv1.SelectedIndex = 0 Then niu = Mfc
             If lv1.SelectedIndex = 2 Then niu = 0
         End If
-        Dim dallara As Double
-        For dallara = Base_pKb2 To Base Step step_pH
-            Dim To_pH As Double = Math.Pow(10, -dallara)
+        Dim coarse_pH As Double
+        For coarse_pH = Start_pH To End_pH Step step_pH
+            Dim To_pH As Double = Math.Pow(10, -coarse_pH)
             Dim KD As Double = Math.Pow(To_pH, PT) + KB1 * Math.Pow(To_pH, (PT - 1)) + KB1 * Kb2 * Math.Pow(To_pH, (PT - 2)) + KB1 * Kb2 * Kb3
             Dim aO As Double = Math.Pow(To_pH, PT) / KD
             Dim a1 As Double = KB1 * Math.Pow(To_pH, PT - 1) / KD
@@ -380,14 +380,14 @@ Partial Public Class MainWindow
             Dim a3 As Double = (KB1 * Kb2 * Kb3) / KD
             Dim to_pHKw As Double = To_pH + Hydrolysis_K
             Dim af As Double = To_pH / to_pHKw
-            Dim to_Bfc As Double = -(af * FormaicCalcium)
+            Dim Ammonium_Term As Double = -(af * Ammonium_Mfc)
             ' PT*Mfc minus (PT*aO + (PT-1)*a1 + a2)*Mfc equals (a1 + 2*a2 + 3*a3)*Mfc, because the
             ' four fractions sum to 1. The water term adds Kw/H - H.
-            Dim fomula_pl As Double = (to_Bfc - niu + PT * Mfc - (PT * aO + (PT - 1) * a1 + a2) * Mfc + (H2O_Dissociation / To_pH - To_pH) * Molarity_Apply_50)
-            If fomula_pl > 0 Then
+            Dim Balance As Double = (Ammonium_Term - niu + PT * Mfc - (PT * aO + (PT - 1) * a1 + a2) * Mfc + (H2O_Dissociation / To_pH - To_pH) * Molarity_Scale)
+            If Balance > 0 Then
                 ' Starting one coarse step back lets the fine pass reach the crossing from below.
-                For wwh As Double = dallara - step_pH To Base Step step_pH / 10
-                    To_pH = Math.Pow(10, -wwh)
+                For fine_pH As Double = coarse_pH - step_pH To End_pH Step step_pH / 10
+                    To_pH = Math.Pow(10, -fine_pH)
                     KD = Math.Pow(To_pH, PT) + KB1 * Math.Pow(To_pH, PT - 1) + KB1 * Kb2 * Math.Pow(To_pH, PT - 2) + KB1 * Kb2 * Kb3
                     aO = Math.Pow(To_pH, PT) / KD
                     a1 = (KB1 * Math.Pow(To_pH, PT - 1)) / KD
@@ -395,35 +395,35 @@ Partial Public Class MainWindow
                     a3 = (KB1 * Kb2 * Kb3) / KD
                     to_pHKw = To_pH + Hydrolysis_K
                     af = To_pH / to_pHKw
-                    to_Bfc = -(af * FormaicCalcium)
-                    fomula_pl = (to_Bfc - niu + PT * Mfc - (PT * aO + (PT - 1) * a1 + a2) * Mfc + (H2O_Dissociation / To_pH - To_pH) * Molarity_Apply_50)
-                    If (fomula_pl > 0) Then
-                        If ccaoh2 Then
-                            Dim Mkho As Double
-                            ' Mkho parses the text under en-US, and the text is then rewritten
-                            ' with the user's separator, e.g. 0.1 becomes 0,1.
-                            If Not (CultureInfo.GetCultureInfo(Nick_cult).NumberFormat.CurrencyDecimalSeparator = ".") Then
-                                Mkho = txMolarity.Text
-                                Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(Nick_cult)
-                                txMolarity.Text = String.Format(CultureInfo.CurrentCulture, "{0:G}", Mkho)
+                    Ammonium_Term = -(af * Ammonium_Mfc)
+                    Balance = (Ammonium_Term - niu + PT * Mfc - (PT * aO + (PT - 1) * a1 + a2) * Mfc + (H2O_Dissociation / To_pH - To_pH) * Molarity_Scale)
+                    If (Balance > 0) Then
+                        If isHydroxide Then
+                            Dim Molarity_Number As Double
+                            ' Molarity_Number parses the text under en-US, and the text is then
+                            ' rewritten with the user's separator, e.g. 0.1 becomes 0,1.
+                            If Not (CultureInfo.GetCultureInfo(User_Culture).NumberFormat.CurrencyDecimalSeparator = ".") Then
+                                Molarity_Number = txMolarity.Text
+                                Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(User_Culture)
+                                txMolarity.Text = String.Format(CultureInfo.CurrentCulture, "{0:G}", Molarity_Number)
                             End If
                             ' For hydroxide the coarse value is reported as 14.001 minus it, not
                             ' the fine value.
-                            Return 14.001 - dallara
+                            Return 14.001 - coarse_pH
                         Else
-                            Dim Mkho As Double
-                            If Not (CultureInfo.GetCultureInfo(Nick_cult).NumberFormat.CurrencyDecimalSeparator = ".") Then
-                                Mkho = txMolarity.Text
-                                Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(Nick_cult)
-                                txMolarity.Text = String.Format(CultureInfo.CurrentCulture, "{0:G}", Mkho)
+                            Dim Molarity_Number As Double
+                            If Not (CultureInfo.GetCultureInfo(User_Culture).NumberFormat.CurrencyDecimalSeparator = ".") Then
+                                Molarity_Number = txMolarity.Text
+                                Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(User_Culture)
+                                txMolarity.Text = String.Format(CultureInfo.CurrentCulture, "{0:G}", Molarity_Number)
                             End If
-                            Return wwh
+                            Return fine_pH
                         End If
                     End If
                 Next
             End If
         Next
-        Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(Nick_cult)
+        Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo(User_Culture)
         Return 15
     End Function
     Sub WriteData()
