@@ -11,14 +11,14 @@ Imports System.Windows.Media
 Partial Public Class MainWindow
     ''' <summary>
     ''' Anions, baseAnion and Valance are parallel lists filled by readData. Entry i of each, and
-    ''' item i of lv2, describe the same anion, so lv2.SelectedIndex indexes all three.
+    ''' item i of lvAnions, describe the same anion, so lvAnions.SelectedIndex indexes all three.
     ''' </summary>
     Private Anions As New List(Of String)
     Private baseAnion As New List(Of String)
     Private Valance As New List(Of String)
     ''' <summary>
     ''' Each cation is a symbol, a space, then a charge. The part before the space builds formulas,
-    ''' and lv1 items follow this order.
+    ''' and lvCations items follow this order.
     ''' </summary>
     Private Cations As New List(Of String)(New String() {"H +", "NH4 +", "K +"})
     Private txpH As New TextBlock
@@ -28,8 +28,8 @@ Partial Public Class MainWindow
 
     Private Sub MainWindow_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         If IO.File.Exists("Anions.da") = False Then WriteData()
-        ' Must run before lv2 is built and before the first calculation, since both index Anions
-        ' and Valance.
+        ' Must run before lvAnions is built and before the first calculation, since both index
+        ' Anions and Valance.
         readData()
 
         ' Puts the caret at the end so keypad entries append.
@@ -58,12 +58,12 @@ Partial Public Class MainWindow
         MainCanvas.Children.Add(txpH)
 
 
-        lv1.SelectedIndex = 0
-        lv2.SelectedIndex = 1
+        lvCations.SelectedIndex = 0
+        lvAnions.SelectedIndex = 1
         Dim st As String = ""
         For i As Short = 0 To Anions.Count - 1
             Dim t As New TextBlock
-            lv2.Items.Add(t)
+            lvAnions.Items.Add(t)
             Dim run1 As Run = New Run
             run1.Text = "  "
             run1.FontSize = 12
@@ -110,7 +110,7 @@ Partial Public Class MainWindow
 
         For i As Short = 0 To Cations.Count - 1
             Dim t As New TextBlock
-            lv1.Items.Add(t)
+            lvCations.Items.Add(t)
             Dim run1 As Run = New Run
             run1.Text = "  "
             run1.FontSize = 12
@@ -182,16 +182,16 @@ Partial Public Class MainWindow
 
 
 
-    Private Sub lv1_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles lv1.MouseDown
+    Private Sub lvCations_MouseDown(sender As System.Object, e As System.Windows.Input.MouseButtonEventArgs) Handles lvCations.MouseDown
     End Sub
 
-    Private Sub lv1_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles lv1.SelectionChanged
-        If lv2.SelectedItem IsNot Nothing And txMolarity IsNot Nothing Then
+    Private Sub lvCations_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles lvCations.SelectionChanged
+        If lvAnions.SelectedItem IsNot Nothing And txMolarity IsNot Nothing Then
             ButtonEquals.IsEnabled = True
         End If
     End Sub
-    Private Sub lv2_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles lv2.SelectionChanged
-        If lv1.SelectedItem IsNot Nothing And txMolarity IsNot Nothing Then
+    Private Sub lvAnions_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles lvAnions.SelectionChanged
+        If lvCations.SelectedItem IsNot Nothing And txMolarity IsNot Nothing Then
             ButtonEquals.IsEnabled = True
         End If
     End Sub
@@ -203,7 +203,7 @@ Partial Public Class MainWindow
         Else
             Dim de As Integer
             ' de is the number of cations needed per anion.
-            Select Case Valance(lv2.SelectedIndex)
+            Select Case Valance(lvAnions.SelectedIndex)
                 Case "-"
                     de = 1
                 Case "2-"
@@ -214,18 +214,18 @@ Partial Public Class MainWindow
             Dim comp As String
             Select Case de
                 Case 1
-                    If lv1.SelectedIndex = 1 Then
-                        comp = Cations(lv1.SelectedIndex).Substring(0, InStr(Cations(lv1.SelectedIndex), " ") - 1) & Anions(lv2.SelectedIndex)
+                    If lvCations.SelectedIndex = 1 Then
+                        comp = Cations(lvCations.SelectedIndex).Substring(0, InStr(Cations(lvCations.SelectedIndex), " ") - 1) & Anions(lvAnions.SelectedIndex)
                     Else
-                        comp = Cations(lv1.SelectedIndex).Substring(0, InStr(Cations(lv1.SelectedIndex), " ") - 1) & Anions(lv2.SelectedIndex)
+                        comp = Cations(lvCations.SelectedIndex).Substring(0, InStr(Cations(lvCations.SelectedIndex), " ") - 1) & Anions(lvAnions.SelectedIndex)
                     End If
                 Case Else
-                    If lv1.SelectedIndex = 1 Then
+                    If lvCations.SelectedIndex = 1 Then
                         ' Ammonium (index 1) is parenthesised when more than one is needed, e.g.
                         ' (NH4)2SO4. Other cations give forms like K2SO4.
-                        comp = "(" & Cations(lv1.SelectedIndex).Substring(0, InStr(Cations(lv1.SelectedIndex), " ") - 1) & ")" & de & Anions(lv2.SelectedIndex)
+                        comp = "(" & Cations(lvCations.SelectedIndex).Substring(0, InStr(Cations(lvCations.SelectedIndex), " ") - 1) & ")" & de & Anions(lvAnions.SelectedIndex)
                     Else
-                        comp = Cations(lv1.SelectedIndex).Substring(0, InStr(Cations(lv1.SelectedIndex), " ") - 1) & de & Anions(lv2.SelectedIndex)
+                        comp = Cations(lvCations.SelectedIndex).Substring(0, InStr(Cations(lvCations.SelectedIndex), " ") - 1) & de & Anions(lvAnions.SelectedIndex)
                     End If
             End Select
             ' Merges leading hydrogens: H with HX gives HHX, which becomes H2X.
@@ -306,7 +306,7 @@ Partial Public Class MainWindow
         ' vanish: KD = H^3 + KB1*H^2 and aO = H/(H+KB1), e.g. KB1 = 1E-5 at pH 5 gives aO = 0.5.
         Dim PT As Double = 3, niu As Double = 0
         Dim Valance_Number As Integer
-        Dim Valance_Atom As String = Valance(lv2.SelectedIndex)
+        Dim Valance_Atom As String = Valance(lvAnions.SelectedIndex)
         Select Case Valance_Atom
             Case "-"
                 Valance_Number = 1
@@ -318,7 +318,7 @@ Partial Public Class MainWindow
         '*************************************************************************
         '                        D i s s o l v e d     C o m p o u n d
         '**************************************************************************
-        Select Case lv1.SelectedIndex - 1
+        Select Case lvCations.SelectedIndex - 1
             Case 1
                 niu = (Valance_Number * Mfc)
             Case 0
@@ -341,7 +341,7 @@ Partial Public Class MainWindow
             Charge_Xml = reader.ReadString()
             ' Every form of one acid shares its base name and its XML charge, so HX and H2X read
             ' the same full set of constants as X.
-            If BaseName_Xml = baseAnion(lv2.SelectedIndex) Then
+            If BaseName_Xml = baseAnion(lvAnions.SelectedIndex) Then
                 Select Case Charge_Xml
                     Case "-"
                         reader.ReadToFollowing("K1")
@@ -364,11 +364,11 @@ Partial Public Class MainWindow
         reader.Close()
         ' Hydroxide overrides the file constant. With H + niu becomes Mfc, and with K + it becomes
         ' 0.
-        If Anions(lv2.SelectedIndex) = "OH" Then
+        If Anions(lvAnions.SelectedIndex) = "OH" Then
             KB1 = 10000
             isHydroxide = True
-            If lv1.SelectedIndex = 0 Then niu = Mfc
-            If lv1.SelectedIndex = 2 Then niu = 0
+            If lvCations.SelectedIndex = 0 Then niu = Mfc
+            If lvCations.SelectedIndex = 2 Then niu = 0
         End If
         Dim coarse_pH As Double
         For coarse_pH = Start_pH To End_pH Step step_pH
